@@ -5,7 +5,7 @@ Partial Module Module1
         ' Off. A misspelled fact or rule name, such as Husbund, only fails at run time.
         Dim family As Object = New Family()
         'Now we call the methode that we want
-        family.Facts(Sub(f)
+        family.Facts(New Action(Of Object)(Sub(f)
                          ' Every name used in the Parent and Married facts below also gets one
                          ' Male or Female fact. The gendered rules such as Father, Brother and
                          ' Aunt test that fact first. Shane appears in no Parent or Married fact.
@@ -88,14 +88,14 @@ Partial Module Module1
                          f.Married("Albert", "May")
                          f.Married("Sean", "Kathy")
                          f.Married("John", "Cleo")
-                     End Sub)
+                     End Sub))
 
 
         ' Rules call one another through family rather than through r. For example, Sibling uses
         ' Father and Mother, Cousin uses Uncle and Aunt, and GreatGrandParent uses GrandParent.
         ' Renaming a rule means changing every rule that refers to it. Some rules pass a single
         ' argument, as in family.Parent(y); what that returns is decided by Family.
-        family.Rules(Sub(r)
+        family.Rules(New Action(Of Object)(Sub(r)
 
                          'Spouse
                          r.Spouse = New Func(Of String, String, Boolean)(Function(x, y) family.Married(x, y) OrElse family.Married(y, x))
@@ -201,7 +201,7 @@ Partial Module Module1
                          'daugtherinlaw
                          r.DaughterInLaw = New Func(Of String, String, Boolean)(Function(x, y) family.Female(x) AndAlso family.ChildInLaw(x, y))
 
-                     End Sub)
+                     End Sub))
 
         'testing one
         Console.WriteLine(family.Cousin("Daniel", "Ian"))

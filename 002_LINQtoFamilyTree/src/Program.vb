@@ -147,6 +147,6 @@ Partial Module Module1
     ''' SIMPSON" becomes "Bart Simpson".
     ''' </summary>
     Public Function ToProper(str As String) As String
-        Return StrConv(str, VbStrConv.ProperCase)
+        Return Globalization.CultureInfo.CurrentCulture.TextInfo.ToTitleCase(str.ToLower())
     End Function
 End Module

@@ -1,0 +1,42 @@
+Public Class FamilyTests
+
+    ' Family's facts and rules are Shared and each New Family() adds its built-in rules again,
+    ' so this one Family serves every test.
+    Private Shared ReadOnly family As Object = New LINQ_to_Family.Module1.Family()
+
+    Shared Sub New()
+        family.Facts(New Action(Of Object)(Sub(f)
+                                               f.Male("Tom")
+                                               f.Female("Ann")
+                                               f.Male("Kid")
+                                               f.Parent("Tom", "Kid")
+                                               f.Parent("Ann", "Kid")
+                                               f.Married("Tom", "Ann")
+                                           End Sub))
+        family.Rules(New Action(Of Object)(Sub(r)
+                                               r.Father = New Func(Of String, String, Boolean)(Function(x, y) family.Male(x) AndAlso family.Parent(x, y))
+                                           End Sub))
+    End Sub
+
+    <Fact>
+    Sub ProgramPrintsThatDanielAndIanAreCousins()
+        Assert.Equal("True" & Environment.NewLine & "Press any key to continue ...", ProgramOutput.Run("LINQtoFamily.dll"))
+    End Sub
+
+    <Fact>
+    Sub TwoArgumentQueryMatchesRecordedPairsOnly()
+        Assert.True(family.Married("Tom", "Ann"))
+        Assert.False(family.Married("Ann", "Tom"))
+        Assert.True(family.Parent(New List(Of String) From {"Nobody", "Ann"}, "Kid"))
+    End Sub
+
+    <Fact>
+    Sub OneArgumentQueryAnswersByRule()
+        Assert.Equal(New List(Of String) From {"Tom", "Ann"}, family.Parent("Kid"))
+        Assert.Equal("Tom", CStr(family.Father("Kid")))
+        Assert.Null(family.Father("Tom"))
+        Assert.True(family.Male("Kid"))
+        Assert.False(family.Male("Ann"))
+    End Sub
+
+End Class
