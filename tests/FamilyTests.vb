@@ -1,7 +1,6 @@
 Public Class FamilyTests
 
-    ' Family's facts and rules are Shared and each New Family() adds its built-in rules again,
-    ' so this one Family serves every test.
+    ' Family's facts and rules are Shared, so the ones this Family gets serve every test.
     Private Shared ReadOnly family As Object = New LINQ_to_Family.Module1.Family()
 
     Shared Sub New()
@@ -37,6 +36,12 @@ Public Class FamilyTests
         Assert.Null(family.Father("Tom"))
         Assert.True(family.Male("Kid"))
         Assert.False(family.Male("Ann"))
+    End Sub
+
+    <Fact>
+    Sub SecondFamilyAnswersBuiltInRules()
+        Dim second As Object = New LINQ_to_Family.Module1.Family()
+        Assert.True(second.Parent("Tom", "Kid"))
     End Sub
 
 End Class

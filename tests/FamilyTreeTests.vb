@@ -1,7 +1,6 @@
 Public Class FamilyTreeTests
 
-    ' FamilyTree's facts and rules are Shared and each New FamilyTree() adds its built-in rules
-    ' again, so this one FamilyTree serves every test.
+    ' FamilyTree's facts and rules are Shared, so the ones this FamilyTree gets serve every test.
     Private Shared ReadOnly tree As Object = New LINQ_to_Family_Tree.Module1.FamilyTree()
 
     Shared Sub New()
@@ -26,6 +25,12 @@ Public Class FamilyTreeTests
         Assert.Equal(New List(Of String) From {"Homer"}, tree.Parent(New List(Of String) From {"bART"}))
         Assert.True(tree.Parent("HOMER", "bart"))
         Assert.False(tree.Parent("bart", "homer"))
+    End Sub
+
+    <Fact>
+    Sub SecondTreeAnswersBuiltInRules()
+        Dim second As Object = New LINQ_to_Family_Tree.Module1.FamilyTree()
+        Assert.True(second.Parent("Homer", "Bart"))
     End Sub
 
     <Fact>

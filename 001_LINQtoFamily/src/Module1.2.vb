@@ -88,11 +88,11 @@ Module Module1
         Private Shared Property mFacts As New List(Of Fact)
         ''' <summary>
         ''' Rule names must be unique here, because lookups by name use Single, which throws on
-        ''' duplicates; each Family construction adds the four built-in rules again.
+        ''' duplicates; the four built-in rules are added once, when Family is first used.
         ''' </summary>
         Private Shared Property mRules As New List(Of Rule)
 
-        Public Sub New()
+        Shared Sub New()
             mRules.Add(
         New Rule With {
             .Name = "Parent",

@@ -79,9 +79,8 @@ Partial Module Module1
                          'Married
                          f.Married("Neal", "Debbie")
                          ' Each couple is listed once, in one order only. The Spouse rule tests
-                         ' both argument orders, so a reversed Married fact is not needed for
-                         ' Spouse. Rules that call Married directly, such as ParentInLaw and
-                         ' ChildInLaw, see only the order given here.
+                         ' both argument orders, so a reversed Married fact is not needed, and
+                         ' ParentInLaw and ChildInLaw go through Spouse.
                          f.Married("Wayne", "Joan")
                          f.Married("Ralph", "Alberta")
                          f.Married("Albertus", "Lydia")
@@ -113,7 +112,7 @@ Partial Module Module1
                          r.Mother = New Func(Of String, String, Boolean)(Function(x, y) family.Female(x) AndAlso family.Parent(x, y))
 
                          'Sibling
-                         r.Sibling = New Func(Of String, String, Boolean)(Function(x, y) family.Father(x) = family.Father(y) AndAlso family.Mother(x) = family.Mother(y) AndAlso Not x = y)
+                         r.Sibling = New Func(Of String, String, Boolean)(Function(x, y) family.Father(x) IsNot Nothing AndAlso family.Mother(x) IsNot Nothing AndAlso family.Father(x) = family.Father(y) AndAlso family.Mother(x) = family.Mother(y) AndAlso Not x = y)
 
                          'Brother
                          r.Brother = New Func(Of String, String, Boolean)(Function(x, y) family.Male(x) AndAlso family.Sibling(x, y))
@@ -184,7 +183,7 @@ Partial Module Module1
                          r.GreatGrandDaughter = New Func(Of String, String, Boolean)(Function(x, y) family.Female(x) AndAlso family.GreatGrandChild(x, y))
 
                          'parent in law
-                         r.ParentInLaw = New Func(Of String, String, Boolean)(Function(x, y) family.Parent(x, family.Married(y)))
+                         r.ParentInLaw = New Func(Of String, String, Boolean)(Function(x, y) family.Parent(x, family.Spouse(y)))
 
                          'fatherinlaw
                          r.FatherInLaw = New Func(Of String, String, Boolean)(Function(x, y) family.Male(x) AndAlso family.ParentInLaw(x, y))
@@ -193,7 +192,7 @@ Partial Module Module1
                          r.MotherInLaw = New Func(Of String, String, Boolean)(Function(x, y) family.Female(x) AndAlso family.ParentInLaw(x, y))
 
                          'childInlaw
-                         r.ChildInLaw = New Func(Of String, String, Boolean)(Function(x, y) family.Married(x, family.Child(y)))
+                         r.ChildInLaw = New Func(Of String, String, Boolean)(Function(x, y) family.Spouse(x, family.Child(y)))
 
                          'sonInLaw
                          r.SonInLaw = New Func(Of String, String, Boolean)(Function(x, y) family.Male(x) AndAlso family.ChildInLaw(x, y))

@@ -10,7 +10,7 @@ Partial Module Module1
         Private Shared Property mFacts As New List(Of Fact)
         Private Shared Property mRules As New List(Of Rule)
 
-        Public Sub New()
+        Shared Sub New()
             'A person is a parent if that person is the father or mother of someone.
             mRules.Add(New Rule() With {.Name = "Parent", .Definition = Function(x, y) mFacts.Where(Function(f) f.Name = "Parent" AndAlso f.Arguments.First() = x AndAlso f.Arguments.Last() = y).Any()})
             mRules.Add(New Rule() With {.Name = "Married", .Definition = Function(x, y) mFacts.Where(Function(f) f.Name = "Married" AndAlso f.Arguments.First() = x AndAlso f.Arguments.Last() = y).Any()})
