@@ -2,7 +2,7 @@ Partial Module Module1
 
     Sub Main()
         ' Declared As Object, so every member call on family is late bound and needs Option Strict
-        ' Off. A misspelled fact or rule name, such as Husbund, only fails at run time.
+        ' Off. A misspelled fact or rule name only fails at run time.
         Dim family As Object = New Family()
         'Now we call the methode that we want
         family.Facts(New Action(Of Object)(Sub(f)
@@ -99,8 +99,8 @@ Partial Module Module1
                          'Spouse
                          r.Spouse = New Func(Of String, String, Boolean)(Function(x, y) family.Married(x, y) OrElse family.Married(y, x))
 
-                         'Husbund
-                         r.Husbund = New Func(Of String, String, Boolean)(Function(x, y) family.Male(x) AndAlso family.Spouse(x, y))
+                         'Husband
+                         r.Husband = New Func(Of String, String, Boolean)(Function(x, y) family.Male(x) AndAlso family.Spouse(x, y))
 
                          'Wife
                          r.Wife = New Func(Of String, String, Boolean)(Function(x, y) family.Female(x) AndAlso family.Spouse(x, y))

@@ -1,7 +1,7 @@
 Partial Module Module1
     Sub Main()
         ' FamilyTree is typed Object, so every member used on it below is late-bound and
-        ' resolved only at run time. Names such as Husbund are not checked when compiling and
+        ' resolved only at run time. Member names are not checked when compiling and
         ' must be spelled the same wherever they are used.
         Dim FamilyTree As Object = New FamilyTree()
 
@@ -57,7 +57,7 @@ Partial Module Module1
                                                    ' checks both orders, so Married("Homer", "Marge")
                                                    ' also makes Marge the spouse of Homer.
                                                    f.Spouse = New Func(Of String, String, Boolean)(Function(x, y) FamilyTree.Married(x, y) OrElse FamilyTree.Married(y, x))
-                                                   f.Husbund = New Func(Of String, String, Boolean)(Function(x, y) FamilyTree.Male(x) AndAlso FamilyTree.Spouse(x, y))
+                                                   f.Husband = New Func(Of String, String, Boolean)(Function(x, y) FamilyTree.Male(x) AndAlso FamilyTree.Spouse(x, y))
                                                    f.Wife = New Func(Of String, String, Boolean)(Function(x, y) FamilyTree.Female(x) AndAlso FamilyTree.Spouse(x, y))
                                                    f.Father = New Func(Of String, String, Boolean)(Function(x, y) FamilyTree.Male(x) AndAlso FamilyTree.Parent(x, y))
                                                    f.Mother = New Func(Of String, String, Boolean)(Function(x, y) FamilyTree.Female(x) AndAlso FamilyTree.Parent(x, y))
