@@ -64,7 +64,7 @@ Partial Module Module1
                                                    ' Siblings must share at least one father and at
                                                    ' least one mother. The x <> y test stops a person
                                                    ' from counting as their own sibling.
-                                                   f.Sibling = New Func(Of String, String, Boolean)(Function(x, y) Equals(FamilyTree.Father(x), FamilyTree.Father(y)) AndAlso Equals(FamilyTree.Mother(x), FamilyTree.Mother(y)) AndAlso x <> y)
+                                                   f.Sibling = New Func(Of String, String, Boolean)(Function(x, y) Overlaps(FamilyTree.Father(x), FamilyTree.Father(y)) AndAlso Overlaps(FamilyTree.Mother(x), FamilyTree.Mother(y)) AndAlso x <> y)
                                                    f.Brother = New Func(Of String, String, Boolean)(Function(x, y) FamilyTree.Male(x) AndAlso FamilyTree.Sibling(x, y))
                                                    f.Sister = New Func(Of String, String, Boolean)(Function(x, y) FamilyTree.Female(x) AndAlso FamilyTree.Sibling(x, y))
 
@@ -133,12 +133,11 @@ Partial Module Module1
     End Sub
 
     ''' <summary>
-    ''' Despite its name, this tests for overlap, not equality. It is True when the two lists
-    ''' share at least one name, so ["Homer"] and ["Homer", "Herb"] match. An empty list on
-    ''' either side gives False, and a Nothing list makes Intersect throw ArgumentNullException.
-    ''' The unqualified Equals calls in the rules bind to this function.
+    ''' True when the two lists share at least one name, so ["Homer"] and ["Homer", "Herb"]
+    ''' match. An empty list on either side gives False, and a Nothing list makes Intersect
+    ''' throw ArgumentNullException.
     ''' </summary>
-    Public Function Equals(lst1 As List(Of String), lst2 As List(Of String)) As Boolean
+    Public Function Overlaps(lst1 As List(Of String), lst2 As List(Of String)) As Boolean
         Return lst1.Intersect(lst2).Any
     End Function
 
