@@ -54,21 +54,20 @@ Partial Module Module1
                         Else
                             For Each p In parameters
                                 results.AddRange(
-                                    mFacts.Select(Function(f) f.Arguments.First()).Distinct().Where(Function(f) f <> p AndAlso foundRule.Definition(f, p))
+                                    mFacts.Select(Function(f) f.Arguments.First()).Distinct().Where(Function(name) name <> p AndAlso foundRule.Definition(name, p))
                                 )
                             Next
 
                             result = results
                         End If
-                        Exit Select
                     Case 1
 
-                        Dim parent As List(Of String)
+                        Dim secondParameters As List(Of String)
 
                         If args(1).GetType() Is GetType(String) Then
-                            parent = New List(Of String) From {Module1.ToProper(args(1).ToString())}
+                            secondParameters = New List(Of String) From {Module1.ToProper(args(1).ToString())}
                         Else
-                            parent = New List(Of String)(CType(args(1), List(Of String)).Select(Function(s) Module1.ToProper(s)))
+                            secondParameters = New List(Of String)(CType(args(1), List(Of String)).Select(Function(s) Module1.ToProper(s)))
                         End If
 
                         result = False
@@ -76,8 +75,8 @@ Partial Module Module1
                         ' The result is True if any pair of names matches. Exit For leaves only
                         ' the inner loop, but result stays True.
                         For Each p In parameters
-                            For Each pa In parent
-                                If foundRule.Definition(p, pa) Then
+                            For Each q In secondParameters
+                                If foundRule.Definition(p, q) Then
                                     result = True
                                     Exit For
                                 End If
